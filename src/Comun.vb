@@ -196,6 +196,7 @@ Public Class Comun
 		Nuevo = 1
 		ModificandoRegistro = 2
 		AplicacionSinIndice = 3
+		MostrandoRegistro = 4
 		Cancelado = 100
 	End Enum
 

@@ -14,7 +14,7 @@ Public Class PropiedadesTS
     Public Property Unico As Boolean = False
     Public Property NumeroObjeto As Integer
     Public Property CapturarEnter As Boolean = True
-    Public Property MayusculasMinusculas As Windows.Controls.CharacterCasing = Windows.Controls.CharacterCasing.Upper
+    Public Property MayusculasMinusculas As System.Windows.Controls.CharacterCasing = System.Windows.Controls.CharacterCasing.Upper
 End Class
 
 <System.ComponentModel.TypeConverter(GetType(System.ComponentModel.ExpandableObjectConverter))>
