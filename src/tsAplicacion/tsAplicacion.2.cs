@@ -1,4 +1,3 @@
-using DevExpress.Mvvm.POCO;
 using PKICOAS;
 using System;
 using System.Linq;
@@ -6,7 +5,6 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
 using System.Windows.Media;
-using tsExportaciones;
 using Comun = zendaVex.Comun;
 
 namespace zendaVex
@@ -51,7 +49,7 @@ namespace zendaVex
                         if (!ModoSuperUsuario)
                             if (Configuracion.FuncionModoSuperUsuario != null)
                             {
-                                ModoSuperUsuario = Configuracion.FuncionModoSuperUsuarioTsAplicacion(this);
+                                ModoSuperUsuario = Configuracion.FuncionModoSuperUsuario(this);
                                 if (ModoSuperUsuario)
                                 {
                                     _ContenedorTsAplicacion.IniciaAnimacionBlink("Modo Super Usuario", System.Windows.Media.Colors.Red);

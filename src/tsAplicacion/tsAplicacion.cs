@@ -121,7 +121,7 @@ namespace zendaVex
 
         #region 'Delegados de las propiedades para saber a que función llamar cuando se pulse un boton'
         public delegate void Ayuda(tsAplicacion sender);
-        public delegate void Diseño(tsAplicacion sender);
+        public delegate byte[] Diseño(Microsoft.EntityFrameworkCore.DbContext Contexto, OperacionDiseñoEnum Operacion, string Aplicacion, ref string TextoDiseño, ref bool Predeterminado, byte[] DiseñoAGuardar);
 
         internal Ayuda DelegadoAyuda
         {
@@ -545,7 +545,7 @@ namespace zendaVex
         {
             // docpanel.Tag holds the current record id, as set in the Estado setter.
             if (GrupoDocumentos is object)
-                Comun.RefrescaAplicaciones((object)GrupoDocumentos.Parent, null, Conversions.ToString(docpanel.Tag), Tipo_ucControlBusqueda);
+                Comun.RefrescaAplicaciones(GrupoDocumentos.Parent, null, Conversions.ToString(docpanel.Tag), Tipo_ucControlBusqueda);
         }
     }
 }
