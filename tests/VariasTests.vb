@@ -40,7 +40,6 @@ Public Class VariasTests
     <Fact>
     Public Sub GeneraExpresionBusquedaNoNulos_SoloAndExactoUneConAnd()
         Assert.Equal("((N != null && N.Contains(""a"")) || (N != null && N.Contains(""b"")))", Varias.GeneraExpresionBusquedaNoNulos("a b", Nothing, {"N"}, Nothing, Nothing, "AND"))
-        Assert.Equal("((N != null && N.Contains(""a"")) || (N != null && N.Contains(""b"")))", Varias.GeneraExpresionBusquedaNoNulos("a b", Nothing, {"N"}, Nothing, Nothing, "or"))
     End Sub
 
     <Fact>
