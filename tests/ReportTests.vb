@@ -8,7 +8,7 @@ Public Class ReportTests
 
     Private ReadOnly Fichero As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
     Private ReadOnly Datos As New List(Of Cliente) From {
-        New Cliente With {.Nombre = "Ana", .Importe = 12.5},
+        New Cliente With {.Nombre = "Ferretería Ñandú", .Importe = 12.5},
         New Cliente With {.Nombre = "Luis, hijo", .Importe = 3}}
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -30,7 +30,7 @@ Public Class ReportTests
     Private Shared Sub CompruebaFilas(Filas As IEnumerable(Of String()))
         Assert.Contains({"Titulo", "Ventas"}, Filas)
         Assert.Contains({"Nombre", "Importe"}, Filas)
-        Assert.Contains({"Ana", "12.5"}, Filas)
+        Assert.Contains({"Ferretería Ñandú", "12.5"}, Filas)
         Assert.Contains({"Luis, hijo", "3"}, Filas)
     End Sub
 
@@ -40,7 +40,7 @@ Public Class ReportTests
 
         Dim Lineas = File.ReadAllLines(Fichero)
         Assert.Equal("Titulo,Ventas", Lineas(1))
-        Assert.Equal({"Nombre,Importe", "Ana,12.5", """Luis, hijo"",3"}, Lineas.Skip(2))
+        Assert.Equal({"Nombre,Importe", "Ferretería Ñandú,12.5", """Luis, hijo"",3"}, Lineas.Skip(2))
     End Sub
 
     <Fact>
@@ -81,7 +81,7 @@ Public Class ReportTests
 
         Dim Texto = TextoPdf(PdfDocument.Open(Fichero)).Replace(" ", "")
         Assert.Contains("TituloVentas", Texto)
-        Assert.Contains("Ana12.5", Texto)
+        Assert.Contains("FerreteríaÑandú12.5", Texto)
         Assert.Contains("Luis,hijo3", Texto)
     End Sub
 
@@ -90,7 +90,7 @@ Public Class ReportTests
         Using Flujo = tsXtraReport.ExportarAPDF(Plantilla("Titulo"), Datos, Titulo)
             Dim Texto = TextoPdf(PdfDocument.Open(Flujo.ToArray())).Replace(" ", "")
             Assert.Contains("TituloVentas", Texto)
-            Assert.Contains("Ana12.5", Texto)
+            Assert.Contains("FerreteríaÑandú12.5", Texto)
         End Using
     End Sub
 

@@ -14,10 +14,7 @@ using System.Xml.Linq;
 using ClosedXML.Excel;
 using DevExpress.XtraReports.Parameters;
 using NPOI.HSSF.UserModel;
-using UglyToad.PdfPig.Content;
-using UglyToad.PdfPig.Core;
-using UglyToad.PdfPig.Fonts.Standard14Fonts;
-using UglyToad.PdfPig.Writer;
+using iTextSharp.text.pdf;
 
 namespace DevExpress.XtraReports.Parameters
 {
@@ -82,19 +79,28 @@ namespace DevExpress.XtraReports.UI
         byte[] Pdf()
         {
             const int linesPerPage = 50;
-            var builder = new PdfDocumentBuilder();
-            var font = builder.AddStandard14Font(Standard14Font.Helvetica);
+            using var output = new MemoryStream();
+            var pdf = new iTextSharp.text.Document(iTextSharp.text.PageSize.A4);
+            var writer = PdfWriter.GetInstance(pdf, output);
+            pdf.Open();
+            var font = BaseFont.CreateFont(BaseFont.HELVETICA, BaseFont.CP1252, BaseFont.NOT_EMBEDDED);
             for (int first = 0; first == 0 || first < document.Count; first += linesPerPage)
             {
-                var page = builder.AddPage(PageSize.A4);
-                double y = page.PageSize.Height - 40;
+                pdf.NewPage();
+                var page = writer.DirectContent;
+                float y = pdf.PageSize.Height - 40;
                 foreach (var line in document.Skip(first).Take(linesPerPage))
                 {
-                    page.AddText(string.Join("  ", line), 10, new PdfPoint(40, y), font);
+                    page.BeginText();
+                    page.SetFontAndSize(font, 10);
+                    page.SetTextMatrix(40, y);
+                    page.ShowText(string.Join("  ", line));
+                    page.EndText();
                     y -= 15;
                 }
             }
-            return builder.Build();
+            pdf.Close();
+            return output.ToArray();
         }
 
         public void ExportToXlsx(string path)
