@@ -12,7 +12,7 @@ Namespace zendaVex
         ReadOnly Property Dispatcher As Threading.Dispatcher
     End Interface
 
-    ''' <summary>A panel holding a screen.</summary>
+    ''' <summary>A panel's content holding a screen; a tsAplicacion tab holds one around its ContenedorTsAplicacion, which is how Comun finds the screen.</summary>
     Public Class ContenedorUC
         Inherits UserControl
         Public _Aplicacion As tsUserControl

@@ -45,7 +45,8 @@ namespace zendaVex
             try
             {
                 _Aplicacion.Contexto.SaveChanges();
-                _Aplicacion.Estado = Comun.EstadosAplicacion.ModificandoRegistro;
+                if (_Aplicacion.Estado != Comun.EstadosAplicacion.ModificandoRegistro)
+                    _Aplicacion.Estado = Comun.EstadosAplicacion.ModificandoRegistro;
                 return true;
             }
             catch (Exception ex)
@@ -127,12 +128,15 @@ namespace zendaVex
                 _Aplicacion.Lineas[i].RestoreLayoutFromStream(new MemoryStream(Originales[i].Diseño));
         }
 
-        /// <summary>The layouts of the screen's grids, in the order of its Lineas.</summary>
+        /// <summary>The layouts of the screen's grids, in the order of its Lineas; an unnamed grid
+        /// is named as ConfiguraAplicacion names it, so that its saved layout is found.</summary>
         public DiseñoRejillas ObtieneDiseñoActual()
         {
             var Diseños = new DiseñoRejillas();
             foreach (var Rejilla in _Aplicacion.Lineas)
             {
+                if (Rejilla.Name == "")
+                    Rejilla.Name = "tsRejilla-" + (_Aplicacion.Lineas.IndexOf(Rejilla) + 1);
                 var Flujo = new MemoryStream();
                 Rejilla.SaveLayoutToStream(Flujo);
                 Diseños.Rejillas.Add(new DiseñoRejilla { Nombre = Rejilla.Name, Diseño = Flujo.ToArray() });
@@ -140,10 +144,11 @@ namespace zendaVex
             return Diseños;
         }
 
-        /// <summary>Function keys that the screen does not handle reach its TeclaFuncionPulsada.</summary>
+        /// <summary>Function keys that the screen does not handle reach its TeclaFuncionPulsada; F10 comes as Key.System, in SystemKey.</summary>
         private void UserControl_KeyDown(object sender, KeyEventArgs e)
         {
-            if (!e.Handled && e.Key >= Key.F1 && e.Key <= Key.F24 && !TeclasDeLaPantalla.Contains(e.Key))
+            var Tecla = e.Key == Key.System ? e.SystemKey : e.Key;
+            if (!e.Handled && Tecla >= Key.F1 && Tecla <= Key.F24 && !TeclasDeLaPantalla.Contains(Tecla))
                 _Aplicacion.LanzaTeclaFuncionPulsada(sender, e);
         }
 

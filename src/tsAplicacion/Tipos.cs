@@ -102,10 +102,10 @@ namespace zendaVex
 
         public bool HayErrores => Errores.Count > 0;
 
-        /// <summary>Drops every error whose key starts with Prefijo.</summary>
+        /// <summary>Drops every error whose key is Prefijo or starts with Prefijo and ":", so "TSGC-3:1" keeps "TSGC-3:12:Nombre".</summary>
         public void LimpiarErrores(string Prefijo)
         {
-            Errores.RemoveAll(x => x.Clave.StartsWith(Prefijo));
+            Errores.RemoveAll(x => x.Clave == Prefijo || x.Clave.StartsWith(Prefijo + ":"));
             Muestra();
         }
 

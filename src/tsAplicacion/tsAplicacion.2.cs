@@ -410,7 +410,7 @@ namespace zendaVex
                     {
                         docpanel = new DevExpress.Xpf.Docking.DocumentPanel();
                         var withBlock = docpanel;
-                        withBlock.Content = _ContenedorTsAplicacion;
+                        withBlock.Content = new ContenedorUC { _Aplicacion = this, Content = _ContenedorTsAplicacion };
                         withBlock.ClosingBehavior = DevExpress.Xpf.Docking.ClosingBehavior.ImmediatelyRemove;
                         if (Configuracion.MostrarBotonCerrarEnPestaña) GrupoDocumentos.ClosePageButtonShowMode = DevExpress.Xpf.Docking.ClosePageButtonShowMode.InAllTabPageHeaders;
                         GrupoDocumentos.Items.Add(docpanel);
@@ -445,9 +445,8 @@ namespace zendaVex
                 if (e.Item.GetType() == typeof(DevExpress.Xpf.Docking.DocumentPanel))
                 {
                     var dp = (DevExpress.Xpf.Docking.DocumentPanel)e.Item;
-                    if (dp.Content.GetType() == typeof(ContenedorTsAplicacion))
+                    if (dp.Content is ContenedorUC uc && uc.Content is ContenedorTsAplicacion t)
                     {
-                        var t = (ContenedorTsAplicacion)dp.Content;
                         var ua = t._Aplicacion;
                         //Darle a desbloquear
                         if (!(ua.BloqueoActivo is null))

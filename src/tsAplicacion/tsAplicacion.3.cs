@@ -113,7 +113,8 @@ namespace zendaVex
         /// <summary>
         /// Walks the content: each tsLayoutItem goes to ControlesTS and its field to
         /// ObjetosSeleccionables, each tsGridControl to Lineas, each other element with children to
-        /// ObjetosContenedores. Items and grids are numbered with Contador as they are found.
+        /// ObjetosContenedores. Items and grids are numbered with Contador as they are found; a grid
+        /// that is an item's field takes the item's number and goes to Lineas too.
         /// </summary>
         private void ObtieneControlesTS(DependencyObject Objeto, List<tsLayoutItem> ControlesTS, List<object> ObjetosContenedores, List<tsGridControl> Lineas, ref int Contador)
         {
@@ -124,6 +125,11 @@ namespace zendaVex
                 case tsLayoutItem Item:
                     Item.PropiedadesTS.NumeroObjeto = ++Contador;
                     ControlesTS.Add(Item);
+                    if (Item.Content is tsGridControl RejillaDelItem)
+                    {
+                        RejillaDelItem.PropiedadesTS.NumeroObjeto = Contador;
+                        Lineas.Add(RejillaDelItem);
+                    }
                     if (Item.Content is Control Campo)
                         PreparaCampo(Item, Campo);
                     break;

@@ -374,10 +374,14 @@ namespace zendaVex
                             DCPrincipal(Background, FuerzaNuevo: false, Refrescar: true);
                             // The same-state change is forced so the read-only rules are reapplied
                             // after the reload. This happens either on request or when the record
-                            // is still held by someone else.
-                            if (ForzarCambioEstado || (BloqueoActivo is object && BloqueoActivo.HaBloqueado == false && BloqueoActivo.Tipobloqueo == tsl5.tsBloqueo.TipoBloqueoEnum.Lectura)) // si no ha sido imposible bloquear el registro lo establece como Readonly
+                            // is still held by someone else; then, as in the Estado setter, the
+                            // screen is made read-only again after the forced change.
+                            bool BloqueadoPorOtro = BloqueoActivo is object && BloqueoActivo.HaBloqueado == false && BloqueoActivo.Tipobloqueo == tsl5.tsBloqueo.TipoBloqueoEnum.Lectura;
+                            if (ForzarCambioEstado || BloqueadoPorOtro) // si no ha sido imposible bloquear el registro lo establece como Readonly
                             {
                                 CambiarEstado(Comun.EstadosAplicacion.ModificandoRegistro, Comun.EstadosAplicacion.ModificandoRegistro, true);
+                                if (BloqueadoPorOtro)
+                                    EstableceSoloLectura(false);
                                 if (ForzarCambioEstado)
                                 {
                                     // The event fires only when forced, with the same state as

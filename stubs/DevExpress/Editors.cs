@@ -35,9 +35,12 @@ namespace DevExpress.Xpf.Editors
         public string Mask { get; set; }
         public MaskType MaskType { get; set; }
         public CharacterCasing CharacterCasing { get; set; }
+
+        /// <summary>Selects the whole text; nothing is drawn here, so there is no selection to show.</summary>
+        public void SelectAll() { }
     }
 
-    public class ComboBoxEdit : BaseEdit
+    public class ComboBoxEdit : TextEdit
     {
         public bool IsPopupOpen { get; set; }
     }
