@@ -133,10 +133,11 @@ namespace zendaVex
         public DiseñoRejillas ObtieneDiseñoActual()
         {
             var Diseños = new DiseñoRejillas();
-            foreach (var Rejilla in _Aplicacion.Lineas)
+            for (int i = 0; i < _Aplicacion.Lineas.Count; i++)
             {
+                var Rejilla = _Aplicacion.Lineas[i];
                 if (Rejilla.Name == "")
-                    Rejilla.Name = "tsRejilla-" + (_Aplicacion.Lineas.IndexOf(Rejilla) + 1);
+                    Rejilla.Name = "tsRejilla-" + (i + 1);
                 var Flujo = new MemoryStream();
                 Rejilla.SaveLayoutToStream(Flujo);
                 Diseños.Rejillas.Add(new DiseñoRejilla { Nombre = Rejilla.Name, Diseño = Flujo.ToArray() });

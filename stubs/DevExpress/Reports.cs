@@ -89,15 +89,15 @@ namespace DevExpress.XtraReports.UI
                 pdf.NewPage();
                 var page = writer.DirectContent;
                 float y = pdf.PageSize.Height - 40;
+                page.BeginText();
+                page.SetFontAndSize(font, 10);
                 foreach (var line in document.Skip(first).Take(linesPerPage))
                 {
-                    page.BeginText();
-                    page.SetFontAndSize(font, 10);
                     page.SetTextMatrix(40, y);
                     page.ShowText(string.Join("  ", line));
-                    page.EndText();
                     y -= 15;
                 }
+                page.EndText();
             }
             pdf.Close();
             return output.ToArray();
