@@ -61,7 +61,7 @@ namespace DevExpress.Xpf.Editors.Settings
 
 namespace DevExpress.Xpf.Grid.LookUp
 {
-    public class LookUpEdit : DevExpress.Xpf.Editors.BaseEdit
+    public class LookUpEdit : DevExpress.Xpf.Editors.TextEdit
     {
         public bool IsPopupOpen { get; set; }
     }

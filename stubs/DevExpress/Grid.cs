@@ -37,6 +37,9 @@ namespace DevExpress.Xpf.Grid
         public object ItemsSource { get; set; }
         public GridColumn CurrentColumn { get; set; }
 
+        /// <summary>Selects all rows; nothing is drawn here, so there is no selection to show.</summary>
+        public void SelectAll() { }
+
         internal object[] Rows() => (ItemsSource as IEnumerable)?.Cast<object>().ToArray() ?? new object[0];
 
         /// <summary>One line a column, in column order: field name, visibility and width.</summary>
