@@ -36,8 +36,8 @@ Public Class Comun
 							' Only the first panel carrying each tag is refreshed.
 							Dim dp As DocumentPanel = lst.First
 							' Exact type comparison: content that only derives from one of these
-							' containers matches no case and is not refreshed.
-							Select Case dp.Content.GetType
+							' containers, or no content, matches no case and is not refreshed.
+							Select Case dp.Content?.GetType
 
 								Case GetType(ContenedorUC) 'tsUserControl
 
@@ -92,7 +92,7 @@ Public Class Comun
 				For Each dg As DocumentGroup In lg.Items.Where(Function(x) x.GetType Is GetType(DocumentGroup))
 					Dim lst As IEnumerable(Of BaseLayoutItem) = dg.Items.Where(Function(p) p.Tag <> DocPanelTag)
 					For Each dp As DocumentPanel In lst
-						Select Case dp.Content.GetType
+						Select Case dp.Content?.GetType
 
 							Case GetType(ContenedorUC) 'tsUserControl
 
@@ -152,9 +152,9 @@ Public Class Comun
 			Try
 				Dim ctr As ucVisualizadorInformesa = CType(CType(e.Item, DocumentPanel).Content, ucVisualizadorInformesa)
 				Dim vm As tsXtraReportPreviewModel = ctr.Visualizador.Model
-				' The report is disposed before the model that holds it. Errors are swallowed so
-				' closing the tab never fails.
-				vm.Report.Dispose()
+				' The report, if set, is disposed before the model that holds it. Errors are
+				' swallowed so closing the tab never fails.
+				vm.Report?.Dispose()
 				vm.Dispose()
 			Catch ex As Exception
 			End Try
@@ -165,7 +165,7 @@ Public Class Comun
 	Private Shared Sub dm_DockItemActivated(sender As Object, ea As DockItemActivatedEventArgs) Handles dm.DockItemActivated
 		If ea.Item IsNot Nothing AndAlso ea.Item.GetType Is GetType(DocumentPanel) Then
 			Dim obj As Object = CType(ea.Item, DocumentPanel).Content
-			If obj.GetType Is GetType(ContenedorCL) Then
+			If obj?.GetType Is GetType(ContenedorCL) Then
 				Dim apcb As ApCabLin = CType(obj, ContenedorCL).Aplicacion
 				If apcb.Refrescar And apcb.DeshabilitarRefresco = False Then
 					apcb.RefrescaUC(False, False)
@@ -174,7 +174,7 @@ Public Class Comun
 				' other content leave both unchanged.
 				DocPanelAnterior = DocPanelActual
 				DocPanelActual = apcb.DocPanel
-			ElseIf obj.GetType Is GetType(ContenedorLineas) Then
+			ElseIf obj?.GetType Is GetType(ContenedorLineas) Then
 				Dim apL As ApLineas = CType(obj, ContenedorLineas).apLinea
 				If apL.Refrescar Then
 					apL.RefrescaUC(False, False)
@@ -182,7 +182,7 @@ Public Class Comun
 				apL.Refrescar = False
 				DocPanelAnterior = DocPanelActual
 				DocPanelActual = apL.DocPanel
-			ElseIf obj.GetType Is GetType(ContenedorUC) Then
+			ElseIf obj?.GetType Is GetType(ContenedorUC) Then
 				Dim apctr As tsUserControl = CType(obj, ContenedorUC)._Aplicacion
 				DocPanelAnterior = DocPanelActual
 				DocPanelActual = apctr.docpanel

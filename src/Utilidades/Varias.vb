@@ -34,7 +34,7 @@ Namespace zendaVex.Utilidades
         ''' <summary>
         ''' Objeto is late bound and must expose Children. The method walks one level at a time and
         ''' recurses only into LayoutGroup and Grid, each matched by its exact type. SoloLectura
-        ''' True disables the matched controls.
+        ''' True disables every Control, of whatever derived type.
         ''' </summary>
         Public Shared Sub EstableceSoloLecturaRecursivo(Objeto As Object, SoloLectura As Boolean)
 
@@ -43,7 +43,7 @@ Namespace zendaVex.Utilidades
             For Each Elemento In Objeto.Children
 
                 'Si es un control, lo bloquea
-                If Elemento.GetType Is GetType(Control) Then
+                If TypeOf Elemento Is Control Then
                     Elemento.isEnabled = Not SoloLectura
 
                     'Si es otro objeto que contenga hijos, recurre
@@ -59,7 +59,9 @@ Namespace zendaVex.Utilidades
         Public Shared Function ByteArraytoBitmapImage(byteArray() As Byte) As BitmapImage
             Dim stream As New System.IO.MemoryStream(byteArray)
             Dim image As New BitmapImage
+            image.BeginInit()
             image.StreamSource = stream
+            image.EndInit()
 
             Return image
         End Function
@@ -71,7 +73,9 @@ Namespace zendaVex.Utilidades
         ''' </summary>
         Public Shared Function StreamToBitmapImage(st As Stream) As BitmapImage
             Dim image As New BitmapImage
+            image.BeginInit()
             image.StreamSource = st
+            image.EndInit()
             Return image
         End Function
 

@@ -468,7 +468,7 @@ namespace zendaVex
         /// <param name="FuncionAyuda">Función que se ejecutará al hacer click sobre el botón de enseñar la ayuda</param>
         /// <param name="FuncionDiseño">Función que se ejecutará al hacer click sobre el botón guardar diseño</param>
         /// <param name="FuncionErrorNoControlado">Función que se ejecuta cuando se produce un error no controlado</param>
-        /// <returns>Dado que la aplicación se planteó para trabajar como una pestaña se devolverá un objeto de tipo dxwGenerica</returns>
+        /// <returns>Dado que la aplicación se planteó para trabajar como una pestaña se devolverá un objeto de tipo dxwGenerica, o null si la carga se cancela</returns>
         /// <remarks>Si se desea  mostrar el usercontrol en una ventana se utilizará el objeto zendaVex.WindowHelper  de la siguiente forma
         ///  dim ventana = aplicacion.AbreVentanaGenerica
         ///  WindowHelper.ShowDialog(ventana, New Point(10, 10))
@@ -476,8 +476,9 @@ namespace zendaVex
         public dxwGenerica AbreVentanaGenerica(Ayuda FuncionAyuda = null, Diseño FuncionDiseño = null, ErrorNoControlado FuncionErrorNoControlado = null, String OtrosParametros = "", DelegadoBloqueo FuncionBloqueo = null)
         {
             // Opens in window mode, which hides the search buttons; showing the returned window is
-            // up to the caller.
+            // up to the caller. A cancelled setup gives no window, as in tab mode.
             ConfiguraAplicacion(FuncionAyuda, FuncionDiseño, FuncionErrorNoControlado, OtrosParametros, FuncionBloqueo, true);
+            if (Estado == Comun.EstadosAplicacion.Cancelado) return null;
             dxwGenerica ventana = new dxwGenerica();
             ventana.WindowState = WindowState.Normal;
             ventana.Content = _ContenedorTsAplicacion;

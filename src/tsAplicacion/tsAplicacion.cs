@@ -158,9 +158,9 @@ namespace zendaVex
             {
                 Comun.EstadosAplicacion Estadoanterior = _Estado;
                 // Leaving edit mode releases the lock taken on entry, unless the move is to Nuevo.
-                // The release happens before CambiarEstado, so it runs even when the change is
-                // refused.
-                if (Estadoanterior == Comun.EstadosAplicacion.ModificandoRegistro & value != Comun.EstadosAplicacion.Nuevo)
+                // Staying in edit mode keeps the lock. The release happens before CambiarEstado,
+                // so it runs even when the change is refused.
+                if (Estadoanterior == Comun.EstadosAplicacion.ModificandoRegistro & value != Comun.EstadosAplicacion.Nuevo & value != Comun.EstadosAplicacion.ModificandoRegistro)
                 {
                     // Only a lock this screen actually obtained is released. A read-only
                     // BloqueoActivo held by another user is left alone.
@@ -262,10 +262,10 @@ namespace zendaVex
 
                                     foreach (var tsgc in Lineas)
                                     {
-                                        // && binds tighter than ||, so superuser mode always makes
-                                        // a grid read-only here. Otherwise a grid is read-only
-                                        // unless it is NoModificable or ModificableEnExistentes.
-                                        bool tsgc_soloLectura = ModoSuperUsuario || tsgc.PropiedadesTS.Modificable != TiposModificacion.NoModificable && tsgc.PropiedadesTS.Modificable != TiposModificacion.ModificableEnExistentes;
+                                        // Superuser mode never forces read-only. Otherwise a grid
+                                        // is read-only unless it is NoModificable or
+                                        // ModificableEnExistentes.
+                                        bool tsgc_soloLectura = ModoSuperUsuario == false && tsgc.PropiedadesTS.Modificable != TiposModificacion.NoModificable && tsgc.PropiedadesTS.Modificable != TiposModificacion.ModificableEnExistentes;
                                         if (tsgc_soloLectura)
                                             tsgc.EstableceSoloLectura(true);
                                         else
@@ -300,10 +300,9 @@ namespace zendaVex
                                         try
                                         {
                                             var ltsContent = ctrl.Content;
-                                            // The field is read-only when in superuser mode, when
-                                            // it is NoModificable, or when it is
-                                            // ModificableEnExistentes.
-                                            EstableceSoloLectura(ltsContent, !(ModoSuperUsuario == false && ctrl.PropiedadesTS.Modificable != TiposModificacion.NoModificable) || ctrl.PropiedadesTS.Modificable == TiposModificacion.ModificableEnExistentes);
+                                            // Outside superuser mode the field is read-only when it
+                                            // is NoModificable or ModificableEnExistentes.
+                                            EstableceSoloLectura(ltsContent, ModoSuperUsuario == false && (ctrl.PropiedadesTS.Modificable == TiposModificacion.NoModificable || ctrl.PropiedadesTS.Modificable == TiposModificacion.ModificableEnExistentes));
                                         }
                                         catch (Exception ex)
                                         {
