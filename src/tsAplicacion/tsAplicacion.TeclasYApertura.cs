@@ -234,13 +234,11 @@ namespace zendaVex
                 DevExpress.Xpf.Core.DXSplashScreen.SetState("Cargando ...");
                 _DelegadoBloqueo = FuncionBloqueo;
                 this.OtrosParametros = OtrosParametros;
-                // The handler is copied into a local before the null check, so an unsubscribe in
-                // between cannot cause a null call.
-                OtrosParametrosEstablecidoEventHandler telefonead = OtrosParametrosEstablecidoEvent;
-                if (!(telefonead is null)) telefonead();
+                // ?.Invoke reads the handler once, so an unsubscribe between the null check and
+                // the call cannot cause a null call.
+                OtrosParametrosEstablecidoEvent?.Invoke();
                 _ContenedorTsAplicacion = new ContenedorTsAplicacion(this);
-                ContenedorTsAplicacionEstablecidoEventHandler telefoneadContenedor = ContenedorTsAplicacionEstablecidoEvent;
-                if (!(telefoneadContenedor is null)) telefoneadContenedor();
+                ContenedorTsAplicacionEstablecidoEvent?.Invoke();
                 DelegadoAyuda = FuncionAyuda;
                 if (DelegadoAyuda is null) _ContenedorTsAplicacion.btAyuda.IsVisible = false;
                 DelegadoDiseño = FuncionDiseño;

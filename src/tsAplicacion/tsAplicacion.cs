@@ -10,7 +10,6 @@ using System.Collections;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Linq;
-using System.Runtime.CompilerServices;
 using System.Threading;
 using System.Windows;
 using System.Windows.Controls;
@@ -173,11 +172,9 @@ namespace zendaVex
                 if (CambiarEstado(Estadoanterior, value))
                 {
                     _Estado = value;
-                    // Copying the delegate to a local first means a handler removed on another
-                    // thread between the check and the call cannot null it out.
-                    var estadoCambiadoEventLoqueSea = EstadoCambiadoEvent;
-                    if (estadoCambiadoEventLoqueSea is object)
-                        estadoCambiadoEventLoqueSea(Estadoanterior, _Estado);
+                    // ?.Invoke reads the delegate once, so a handler removed on another thread
+                    // between the check and the call cannot null it out.
+                    EstadoCambiadoEvent?.Invoke(Estadoanterior, _Estado);
                     // The lock is requested only after _Estado already says ModificandoRegistro,
                     // so the delegate sees the new state. With no DelegadoBloqueo, BloqueoActivo
                     // keeps its previous value.
@@ -385,9 +382,7 @@ namespace zendaVex
                                 {
                                     // The event fires only when forced, with the same state as
                                     // both old and new.
-                                    var estadoCambiadoEventLoqueSea = EstadoCambiadoEvent;
-                                    if (estadoCambiadoEventLoqueSea is object)
-                                        estadoCambiadoEventLoqueSea(Comun.EstadosAplicacion.ModificandoRegistro, Comun.EstadosAplicacion.ModificandoRegistro);
+                                    EstadoCambiadoEvent?.Invoke(Comun.EstadosAplicacion.ModificandoRegistro, Comun.EstadosAplicacion.ModificandoRegistro);
                                 }
                             }
 
@@ -531,9 +526,7 @@ namespace zendaVex
 
         internal void LanzaTeclaFuncionPulsada(object sender, KeyEventArgs e)
         {
-            var teclafuncion_LoqueSea = TeclaFuncionPulsadaEvent;
-            if (teclafuncion_LoqueSea is object)
-                teclafuncion_LoqueSea(RuntimeHelpers.GetObjectValue(sender), e);
+            TeclaFuncionPulsadaEvent?.Invoke(sender, e);
         }
 
         /// <summary>
