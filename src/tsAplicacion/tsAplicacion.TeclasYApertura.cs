@@ -171,7 +171,7 @@ namespace zendaVex
                                                     tsRejilla.View.MoveNextRow();
                                                     tsRejilla.CurrentColumn = tsRejilla.Columns.First(); //Columna Primera.
                                                 }
-                                            } while ((ObjetoActual as tsGridControl).CurrentColumn.TabStop == false);
+                                            } while (tsRejilla.CurrentColumn.TabStop == false);
                                             e.Handled = true;
                                         }
                                 }
@@ -265,7 +265,7 @@ namespace zendaVex
                         tsGridControl.EstableceFilterPopupModePredeterminados(_Linea);
                     // Enter navigation follows this list, so it must be ordered by TabIndex before
                     // the key handler is attached.
-                    ObjetosSeleccionables = ObjetosSeleccionables.OrderBy(os => os.TabIndex).Select(os => os).ToList();
+                    ObjetosSeleccionables = ObjetosSeleccionables.OrderBy(os => os.TabIndex).ToList();
                     this.Loaded += uc_Loaded;
                     this.PreviewKeyDown += uc_PreviewKeyDown;
                     if (!(DelegadoDiseño is null) && Lineas.Count > 0)
@@ -281,8 +281,7 @@ namespace zendaVex
                             bd = DelegadoDiseño(Contexto, OperacionDiseñoEnum.getDiseñoRejilla, this.GetType().ToString(), ref TextoDiseño, ref Predeterminado, null);
                             if (!(bd is null))
                             {
-                                DiseñoRejillas DiseñosRejilla = new DiseñoRejillas();
-                                DiseñosRejilla = (DiseñoRejillas)tsl5.Utilidades.deserializar(System.Text.Encoding.Unicode.GetString(bd), DiseñosRejilla.GetType());
+                                DiseñoRejillas DiseñosRejilla = (DiseñoRejillas)tsl5.Utilidades.deserializar(System.Text.Encoding.Unicode.GetString(bd), typeof(DiseñoRejillas));
                                 int index = 0;
                                 foreach (tsGridControl rejilla in Lineas)
                                 {
@@ -304,7 +303,7 @@ namespace zendaVex
                                     }
                                     catch (Exception ex)
                                     {
-                                        if (!(( DelegadoErrorNoControlado) is null)) DelegadoErrorNoControlado.Invoke(this, ex);
+                                        if (!(DelegadoErrorNoControlado is null)) DelegadoErrorNoControlado.Invoke(this, ex);
                                     }
                                 }
                             }
@@ -407,9 +406,8 @@ namespace zendaVex
                     if (ldockpanels.Count() == 0)
                     {
                         docpanel = new DevExpress.Xpf.Docking.DocumentPanel();
-                        var withBlock = docpanel;
-                        withBlock.Content = new ContenedorUC { _Aplicacion = this, Content = _ContenedorTsAplicacion };
-                        withBlock.ClosingBehavior = DevExpress.Xpf.Docking.ClosingBehavior.ImmediatelyRemove;
+                        docpanel.Content = new ContenedorUC { _Aplicacion = this, Content = _ContenedorTsAplicacion };
+                        docpanel.ClosingBehavior = DevExpress.Xpf.Docking.ClosingBehavior.ImmediatelyRemove;
                         if (Configuracion.MostrarBotonCerrarEnPestaña) GrupoDocumentos.ClosePageButtonShowMode = DevExpress.Xpf.Docking.ClosePageButtonShowMode.InAllTabPageHeaders;
                         GrupoDocumentos.Items.Add(docpanel);
                         Comun.dm.Activate(docpanel);

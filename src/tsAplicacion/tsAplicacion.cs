@@ -245,12 +245,11 @@ namespace zendaVex
                                     // not stop the rest from being set.
                                     foreach (tsLayoutItem ctrl in ControlesTS)
                                     {
-                                        var ltsContent = ctrl.Content;
                                         try
                                         {
                                             // On an existing record, fields marked NoModificable
                                             // or ModificableEnNuevos become read-only.
-                                            EstableceSoloLectura(ltsContent, ctrl.PropiedadesTS.Modificable == TiposModificacion.NoModificable || ctrl.PropiedadesTS.Modificable == TiposModificacion.ModificableEnNuevos);
+                                            EstableceSoloLectura(ctrl.Content, ctrl.PropiedadesTS.Modificable == TiposModificacion.NoModificable || ctrl.PropiedadesTS.Modificable == TiposModificacion.ModificableEnNuevos);
                                         }
                                         catch (Exception ex)
                                         {
@@ -271,12 +270,9 @@ namespace zendaVex
                                         {
                                             // The delete item is found by its Tag "MI_ELIMINA". It
                                             // is enabled exactly when the grid is editable.
-                                            var MiEliminar = tsgc.ContextMenu.Items.Cast<MenuItem>().Select(m => m).Where(m => Operators.ConditionalCompareObjectEqual(m.Tag, "MI_ELIMINA", false));
+                                            var MiEliminar = tsgc.ContextMenu.Items.Cast<MenuItem>().Where(m => Operators.ConditionalCompareObjectEqual(m.Tag, "MI_ELIMINA", false));
                                             if (MiEliminar.Count() > 0)
-                                            {
-                                                var elimina_ctxmenu = MiEliminar.First();
-                                                elimina_ctxmenu.IsEnabled = !tsgc_soloLectura;
-                                            }
+                                                MiEliminar.First().IsEnabled = !tsgc_soloLectura;
                                         }
                                     }
 
@@ -296,10 +292,9 @@ namespace zendaVex
                                     {
                                         try
                                         {
-                                            var ltsContent = ctrl.Content;
                                             // Outside superuser mode the field is read-only when it
                                             // is NoModificable or ModificableEnExistentes.
-                                            EstableceSoloLectura(ltsContent, ModoSuperUsuario == false && (ctrl.PropiedadesTS.Modificable == TiposModificacion.NoModificable || ctrl.PropiedadesTS.Modificable == TiposModificacion.ModificableEnExistentes));
+                                            EstableceSoloLectura(ctrl.Content, ModoSuperUsuario == false && (ctrl.PropiedadesTS.Modificable == TiposModificacion.NoModificable || ctrl.PropiedadesTS.Modificable == TiposModificacion.ModificableEnExistentes));
                                         }
                                         catch (Exception ex)
                                         {
@@ -318,12 +313,9 @@ namespace zendaVex
                                             tsgc.ReEstableceValoresDefectoSoloLectura();
                                         if (tsgc.ContextMenu is object)
                                         {
-                                            var MiEliminar = tsgc.ContextMenu.Items.Cast<MenuItem>().Select(m => m).Where(m => Operators.ConditionalCompareObjectEqual(m.Tag, "MI_ELIMINA", false));
+                                            var MiEliminar = tsgc.ContextMenu.Items.Cast<MenuItem>().Where(m => Operators.ConditionalCompareObjectEqual(m.Tag, "MI_ELIMINA", false));
                                             if (MiEliminar.Count() > 0)
-                                            {
-                                                var elimina_ctxmenu = MiEliminar.First();
-                                                elimina_ctxmenu.IsEnabled = !tsgc_soloLectura;
-                                            }
+                                                MiEliminar.First().IsEnabled = !tsgc_soloLectura;
                                         }
                                     }
 
@@ -422,8 +414,7 @@ namespace zendaVex
         {
             try
             {
-                Comun.EstadosAplicacion DCPrincipalRet = EstableceDCPrincipal(BackGround, FuerzaNuevo, Refrescar);
-                return DCPrincipalRet;
+                return EstableceDCPrincipal(BackGround, FuerzaNuevo, Refrescar);
             }
             catch (Exception ex)
             {
@@ -458,19 +449,16 @@ namespace zendaVex
         /// </summary>
         public void AgregaErroresTSGC(tsGridControl tsgc, Hashtable MensajesError, DevExpress.Xpf.Grid.GridRowValidationEventArgs e)
         {
+            ErroresValidacion.LimpiarErrores("TSGC-" + tsgc.PropiedadesTS.NumeroObjeto.ToString() + ":" + e.RowHandle.ToString());
+            string MensajesErrorColumnas = "";
+            foreach (DictionaryEntry ms in MensajesError)
             {
-                var withBlock = ErroresValidacion;
-                withBlock.LimpiarErrores("TSGC-" + tsgc.PropiedadesTS.NumeroObjeto.ToString() + ":" + e.RowHandle.ToString());
-                string MensajesErrorColumnas = "";
-                foreach (DictionaryEntry ms in MensajesError)
-                {
-                    withBlock.AgregaError(new ErrorValidacion("TSGC-" + tsgc.PropiedadesTS.NumeroObjeto.ToString() + ":" + e.RowHandle.ToString() + ":" + ms.Key, tsgc, ms.Value, null, DevExpress.XtraEditors.DXErrorProvider.ErrorType.Critical), e);
-                    // The row-level message joins every column message, with one per line.
-                    MensajesErrorColumnas += ms.Value + "\r\n";
-                }
-
-                e.SetError(MensajesErrorColumnas);
+                ErroresValidacion.AgregaError(new ErrorValidacion("TSGC-" + tsgc.PropiedadesTS.NumeroObjeto.ToString() + ":" + e.RowHandle.ToString() + ":" + ms.Key, tsgc, ms.Value, null, DevExpress.XtraEditors.DXErrorProvider.ErrorType.Critical), e);
+                // The row-level message joins every column message, with one per line.
+                MensajesErrorColumnas += ms.Value + "\r\n";
             }
+
+            e.SetError(MensajesErrorColumnas);
         }
 
         /// <summary>
@@ -508,8 +496,8 @@ namespace zendaVex
                     ContenedorTsAplicacion.bePlantilla.IsVisible = !(!(ContenedorTsAplicacion.cbPlantillaAImprimir.ItemsSource is object) || Conversions.ToBoolean(Operators.CompareObjectEqual(NewLateBinding.LateGet(ContenedorTsAplicacion.cbPlantillaAImprimir.ItemsSource, null, "Count", new object[] { }, null, null, null), 0, false)) || !PermisosConcedidos.Impresion);
                     ContenedorTsAplicacion.btImprimirPlantilla.IsVisible = !(!(ContenedorTsAplicacion.cbPlantillaAImprimir.ItemsSource is object) || Conversions.ToBoolean(Operators.CompareObjectEqual(NewLateBinding.LateGet(ContenedorTsAplicacion.cbPlantillaAImprimir.ItemsSource, null, "Count", new object[] { }, null, null, null), 0, false)) || !PermisosConcedidos.Impresion);
                     // The action controls follow the same rule with no permission check.
-                    ContenedorTsAplicacion.beAcciones.IsVisible = Conversions.ToBoolean(Operators.NotObject(!(ContenedorTsAplicacion.cbAcciones.ItemsSource is object) || Conversions.ToBoolean(Operators.CompareObjectEqual(NewLateBinding.LateGet(ContenedorTsAplicacion.cbAcciones.ItemsSource, null, "Count", new object[] { }, null, null, null), 0, false))));
-                    ContenedorTsAplicacion.btAcciones.IsVisible = Conversions.ToBoolean(Operators.NotObject(!(ContenedorTsAplicacion.cbAcciones.ItemsSource is object) || Conversions.ToBoolean(Operators.CompareObjectEqual(NewLateBinding.LateGet(ContenedorTsAplicacion.cbAcciones.ItemsSource, null, "Count", new object[] { }, null, null, null), 0, false))));
+                    ContenedorTsAplicacion.beAcciones.IsVisible = !(!(ContenedorTsAplicacion.cbAcciones.ItemsSource is object) || Conversions.ToBoolean(Operators.CompareObjectEqual(NewLateBinding.LateGet(ContenedorTsAplicacion.cbAcciones.ItemsSource, null, "Count", new object[] { }, null, null, null), 0, false)));
+                    ContenedorTsAplicacion.btAcciones.IsVisible = !(!(ContenedorTsAplicacion.cbAcciones.ItemsSource is object) || Conversions.ToBoolean(Operators.CompareObjectEqual(NewLateBinding.LateGet(ContenedorTsAplicacion.cbAcciones.ItemsSource, null, "Count", new object[] { }, null, null, null), 0, false)));
                 }
                 catch (Exception ex2)
                 {
