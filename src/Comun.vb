@@ -147,7 +147,7 @@ Public Class Comun
 	End Sub
 
 	Private Shared Sub dm_DockItemClosed(sender As Object, e As DockItemClosedEventArgs) Handles dm.DockItemClosed
-		If CType(e.Item, FrameworkElement).Tag = "visualizadorinformes" Then
+		If e.Item.Tag = "visualizadorinformes" Then
 
 			Try
 				Dim ctr As ucVisualizadorInformesa = CType(CType(e.Item, DocumentPanel).Content, ucVisualizadorInformesa)
